@@ -135,6 +135,8 @@ Public Class config
 
         Try
             If intCloseMode = 1 Then
+                ' 次に閉じるとき（Mono ではキャンセルボタンの処理より先に閉じる）に残さない
+                intCloseMode = 0
                 '設定ファイルのオープン
                 Dim comAry As New common
                 Dim iniAry As New commonINI(comAry.strIniName)
@@ -322,6 +324,8 @@ Public Class config
         ' Save only runs in FormClosing when this is 1. Closing with the title bar X leaves it at
         ' 0, so nothing is written.
         intCloseMode = 1
+        ' 閉じるのは intCloseMode を設定した後（ボタンの DialogResult では、Mono はこの処理より先に閉じる）
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click

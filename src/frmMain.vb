@@ -451,10 +451,10 @@ Public Class frmMain
       strRbkPath = dlgSaveRBK.FileName
       ' The chosen file's folder becomes the new default backup folder. For example,
       ' "D:\bk\rules.rbk" gives "D:\bk", which is also stored as BackupPath.
-      strFilename = strRbkPath.Split("\"c)
+      strFilename = strRbkPath.Split(Path.DirectorySeparatorChar)
       Dim strWorkPath As String = ""
       For i As Integer = 0 To strFilename.Count - 2
-        strWorkPath &= strFilename(i) & "\"
+        strWorkPath &= strFilename(i) & Path.DirectorySeparatorChar
       Next
       strCurrentRBK = strWorkPath.Substring(0, strWorkPath.Length - 1)
       objINI.SetIniString("Application", "BackupPath", strCurrentRBK)
@@ -508,10 +508,10 @@ Public Class frmMain
       strRbkPath = dlgOpenRBK.FileName
 
       Dim strFilename() As String
-      strFilename = strRbkPath.Split("\"c)
+      strFilename = strRbkPath.Split(Path.DirectorySeparatorChar)
       Dim strWorkPath As String = ""
       For i As Integer = 0 To strFilename.Count - 2
-        strWorkPath &= strFilename(i) & "\"
+        strWorkPath &= strFilename(i) & Path.DirectorySeparatorChar
       Next
       strCurrentRBK = strWorkPath.Substring(0, strWorkPath.Length - 1)
       objINI.SetIniString("Application", "BackupPath", strCurrentRBK)
