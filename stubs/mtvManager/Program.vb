@@ -17,7 +17,7 @@ Module Program
         Dim name As String = If(options.Contains("/gt"), "mAgicマネージャ GT", "mAgicマネージャ Digital")
         Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(MTV_REG_KEY)
             key.SetValue(MTV_REG_VALUE, name)
-            key.Flush()
+            key.Flush()     ' Mono は保存を遅らせるため、他のプロセスから読めるようすぐ書き出す
         End Using
         Console.WriteLine(name)
         If options.Contains("/busy") Then
