@@ -54,25 +54,6 @@ Public Class CommonTests
     End Sub
 
     <Fact>
-    Public Sub BackupThenRestoreBringsBackExactlyTheSavedRules()
-        Dim mdb As String = NewMdb()
-        Dim rbk As String = Path.ChangeExtension(mdb, ".rbk")
-        Dim saved As String = Rules(mdb)
-        Dim objSql As SqlInterface = Connect(mdb)
-        Assert.True(objCommon.saveCSV(objSql, rbk))
-        objSql.Disconnect()
-        Assert.Equal("rule_id,keyword,service_id,genre,weekdays,start_time,end_time,enabled", File.ReadLines(rbk).First())
-
-        Sql(mdb, "DELETE FROM auto_record_rule WHERE rule_id = 1; UPDATE auto_record_rule SET keyword = 'x'; INSERT INTO auto_record_rule (rule_id) VALUES (9);")
-        objSql = Connect(mdb)
-        objSql.BeginTransaction()
-        Assert.True(objCommon.loadCSV(objSql, rbk))
-        objSql.Commit()
-        objSql.Disconnect()
-        Assert.Equal(saved, Rules(mdb))
-    End Sub
-
-    <Fact>
     Public Sub RestoreRefusesFilesThatAreNoBackup()
         Dim mdb As String = NewMdb()
         Dim saved As String = Rules(mdb)

@@ -224,6 +224,37 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub BackupThenRestoreBringsBackExactlyTheSavedRules()
+        Dim mdb As String = NewMdb()
+        Dim folder As String = Path.Combine(Path.GetDirectoryName(mdb), "rbk")
+        Directory.CreateDirectory(folder)
+        Dim rbk As String = Path.Combine(folder, "rules.rbk")
+        WriteIni(mdb)
+        StartManager()
+        ' ファイルダイアログにはファイル名を入れて保存・開くを押す
+        ui.OnDialog = Sub(dialog)
+                          Dim controls As New List(Of Control) From {dialog}
+                          For i As Integer = 0 To Integer.MaxValue
+                              If i >= controls.Count Then Exit For
+                              controls.AddRange(controls(i).Controls.Cast(Of Control)())
+                          Next
+                          Dim button As Button = controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Save" OrElse b.Text = "Open")
+                          If button Is Nothing Then Return
+                          controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = rbk
+                          button.PerformClick()
+                      End Sub
+        Dim saved As String = Rules(mdb)
+        WithMain(Sub(main) main.btnBackup.PerformClick())
+        Assert.Equal("rule_id,keyword,service_id,genre,weekdays,start_time,end_time,enabled", File.ReadLines(rbk).First())
+        Assert.Equal(folder, New commonINI(IniPath).GetIniString("Application", "BackupPath", ""))
+
+        Sql(mdb, "DELETE FROM auto_record_rule WHERE rule_id = 1; UPDATE auto_record_rule SET keyword = 'x'; INSERT INTO auto_record_rule (rule_id) VALUES (9);")
+        WithMain(Sub(main) main.btnRestore.PerformClick())
+        Assert.Equal({"インポート完了|正常にインポートされました。"}, ui.Messages)
+        Assert.Equal(saved, Rules(mdb))
+    End Sub
+
+    <Fact>
     Public Sub RestartStopsStartsAndRelaunchesManager()
         WriteIni(NewMdb(), deviceIds:="PCI\VEN_1&DEV_2\3;USB\VID_4")
         SetServices("Running")
