@@ -6,14 +6,6 @@ Public Class BatchTests
         StopManagers()
     End Sub
 
-    Private Function Kb(ByVal path As String) As String
-        Return (New FileInfo(path).Length \ 1024).ToString("#,##0") & " KB"
-    End Function
-
-    Private Sub AddFreeSpace(ByVal mdb As String)
-        Sql(mdb, "CREATE TABLE junk (x); INSERT INTO junk VALUES (zeroblob(200000)); DROP TABLE junk;")
-    End Sub
-
     <Fact>
     Public Sub BatchOptimizeDeletesCompactsAndLogsSizes()
         Dim mdb As String = NewMdb()

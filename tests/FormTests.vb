@@ -32,7 +32,7 @@ Public Class FormTests
         WriteIni(mdb)
         StartManager()
         WithMain(Sub(main)
-                     Assert.Equal("MDBファイルサイズ： " & (New FileInfo(mdb).Length \ 1024).ToString("#,##0") & " KB", main.lblMsg.Text)
+                     Assert.Equal("MDBファイルサイズ： " & Kb(mdb), main.lblMsg.Text)
                      Ui.Hover(main.btnBackup)
                      Assert.StartsWith("おまかせ録画条件のバックアップを行います。", main.lblMsg.Text)
                      main.File_QuitMenuItem.PerformClick()
@@ -57,7 +57,7 @@ Public Class FormTests
                           settings.txtBackDay.Text = "14"
                           settings.btnOK.PerformClick()
                       End Sub
-        WithMain(Sub(main) Assert.Equal("MDBファイルサイズ： " & (New FileInfo(mdb).Length \ 1024).ToString("#,##0") & " KB", main.lblMsg.Text))
+        WithMain(Sub(main) Assert.Equal("MDBファイルサイズ： " & Kb(mdb), main.lblMsg.Text))
         Dim ini As New commonINI(IniPath)
         Assert.Equal(mdb, ini.GetIniString("Application", "DbFilePath", ""))
         Assert.Equal("1", ini.GetIniString("DbDelete", "DelRecord", ""))
@@ -160,7 +160,7 @@ Public Class FormTests
             Assert.Contains("全体のデータ件数：" & vbCrLf & "　　30 件" & vbCrLf & "　　" & Now.AddDays(-30).ToString("yyyy/MM/dd") & " ～ " & Now.AddDays(5).ToString("yyyy/MM/dd"), report)
             Assert.Contains("過去のデータ件数：" & vbCrLf & "　　20 件", report)
             Assert.Contains("　　10 件" & vbCrLf & vbCrLf & "MDBファイルサイズ：", report)
-            Assert.Contains("　　" & (New FileInfo(mdb).Length \ 1024).ToString("#,##0") & " KB (" & New FileInfo(mdb).Length.ToString("#,##0") & " Byte)", report)
+            Assert.Contains("　　" & Kb(mdb) & " (" & New FileInfo(mdb).Length.ToString("#,##0") & " Byte)", report)
             Assert.Contains("削除できるデータは全体の50％未満です。", report)
         Next
         Assert.DoesNotContain("10日前として算出します", reports(0))
@@ -170,7 +170,7 @@ Public Class FormTests
     <Fact>
     Public Sub OptimizeDeletesOldEntriesAndCompacts()
         Dim mdb As String = NewMdb()
-        Sql(mdb, "CREATE TABLE junk (x); INSERT INTO junk VALUES (zeroblob(200000)); DROP TABLE junk;")
+        AddFreeSpace(mdb)
         Dim before As Long = New FileInfo(mdb).Length
         WriteIni(mdb)
         StartManager()

@@ -51,6 +51,16 @@ Friend Module Env
         End Using
     End Function
 
+    ''' <summary>圧縮で縮むよう、MDBに約200KBの空きページを作る</summary>
+    Public Sub AddFreeSpace(ByVal mdb As String)
+        Sql(mdb, "CREATE TABLE junk (x); INSERT INTO junk VALUES (zeroblob(200000)); DROP TABLE junk;")
+    End Sub
+
+    ''' <summary>プログラムと同じ形のファイルサイズ（KB、切り捨て）</summary>
+    Public Function Kb(ByVal path As String) As String
+        Return (New FileInfo(path).Length \ 1024).ToString("#,##0") & " KB"
+    End Function
+
     Public Function Count(ByVal mdb As String, ByVal table As String) As Long
         Return CLng(Sql(mdb, "SELECT count(*) FROM " & table))
     End Function
