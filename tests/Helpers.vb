@@ -93,9 +93,6 @@ Friend Module Env
         Using starter As Process = Process.Start(New ProcessStartInfo("setsid", "-f """ & exe & """ " & String.Join(" ", args)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             starter.StandardOutput.ReadLine()
         End Using
-        ' Mono のレジストリは書き込みの約3秒後にスレッドを起こして保存する。その CPU 時間が
-        ' 再起動前の「動作中」の判定に入らないよう、落ち着くまで待つ
-        Thread.Sleep(4000)
         Return Process.GetProcessById(Managers().Single())
     End Function
 

@@ -15,9 +15,17 @@ Module Program
             options.Add(arg.ToLowerInvariant())
         Next
         Dim name As String = If(options.Contains("/gt"), "mAgicマネージャ GT", "mAgicマネージャ Digital")
-        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(MTV_REG_KEY)
-            key.SetValue(MTV_REG_VALUE, name)
-            key.Flush()     ' Mono は保存を遅らせるため、他のプロセスから読めるようすぐ書き出す
+        If options.Contains("/register") Then
+            Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(MTV_REG_KEY)
+                key.SetValue(MTV_REG_VALUE, name)
+                key.Flush()     ' Mono は保存を遅らせるため、他のプロセスから読めるようすぐ書き出す
+            End Using
+            Return
+        End If
+        ' Mono のレジストリは書き込みの後にスレッドを起こして保存し、そのスレッドは十数秒後に終わる。
+        ' その CPU 時間で待機中のマネージャが「動作中」に見えないよう、書き込みは別プロセスで行う
+        Using register As Process = Process.Start(New ProcessStartInfo("/proc/self/exe", "/register " & String.Join(" ", args)) With {.UseShellExecute = False})
+            register.WaitForExit()
         End Using
         Console.WriteLine(name)
         If options.Contains("/busy") Then
