@@ -21,9 +21,6 @@ Public Class analyze
         'オープンするファイル名を取得　※最適化完了後に解凍を行ったときに更適化前にすり替わる際に
         'ファイル共有違反のエラーが出る為、テンポラリファイルを作り、それを元に処理を行う
         Dim tempFile As String = System.IO.Path.GetTempFileName()
-        ' Overwrite must be True because GetTempFileName has already created an empty file at that
-        ' path.
-        System.IO.File.Copy(strCurrentMDB, tempFile, True)
 
         ' --- 処理開始
         txtPrint.Clear()
@@ -42,6 +39,10 @@ Public Class analyze
         Dim dtmDelDay As DateTime = Nothing
 
         Try
+            ' Overwrite must be True because GetTempFileName has already created an empty file at
+            ' that path. A copy that fails ends in the catch, and the temp file is still deleted.
+            System.IO.File.Copy(strCurrentMDB, tempFile, True)
+
             ' --- 接続 ---
             objSqlInterface.Connect(strCon1, -1)
 

@@ -31,10 +31,9 @@ Public Class commonDB
             myCmd.AppendLine("WHERE ")
             ' The # delimiters make this an Access SQL date literal. Only the date part of
             ' datDelDate is kept and the test is strict, so an entry ending at 10:00 on that same
-            ' day is kept; only entries ending before that day's midnight are returned. In the
-            ' format string, "/" is replaced by the current culture's date separator, not a fixed
-            ' slash.
-            myCmd.AppendLine("     event_etime < #" & datDelDate.ToString("yyyy/MM/dd") & "# ")
+            ' day is kept; only entries ending before that day's midnight are returned. The
+            ' invariant culture keeps the slashes and the Gregorian year whatever the user's culture.
+            myCmd.AppendLine("     event_etime < #" & datDelDate.ToString("yyyy/MM/dd", Globalization.CultureInfo.InvariantCulture) & "# ")
 
             ret = DbAccess.ExecuteSql(myCmd.ToString, -1)
 
@@ -90,7 +89,7 @@ Public Class commonDB
             myCmd.AppendLine("WHERE ")
             ' Same cutoff rule as GetDelRecord, with today as the date. Now.Date is today's
             ' midnight, so entries that ended earlier today are not returned.
-            myCmd.AppendLine("     event_etime < #" & Now.Date.ToString("yyyy/MM/dd") & "# ")
+            myCmd.AppendLine("     event_etime < #" & Now.Date.ToString("yyyy/MM/dd", Globalization.CultureInfo.InvariantCulture) & "# ")
 
             ret = DbAccess.ExecuteSql(myCmd.ToString, -1)
 

@@ -216,8 +216,12 @@ Public Class config
                 End If
             End If
 
+        Catch ex As OverflowException
+            ' CInt above: a day count too large for an Integer is refused like the other input errors.
+            MessageBox.Show("日数が大きすぎます", "入力エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            e.Cancel = True
         Catch ex As Exception
-            ' Errors are only reported. e.Cancel is not set, so the dialog still closes.
+            ' Other errors are only reported. e.Cancel is not set, so the dialog still closes.
             MessageBox.Show(ex.ToString(), "システムエラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 

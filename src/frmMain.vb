@@ -85,8 +85,8 @@ Public Class frmMain
       For i As Integer = 1 To args.Count - 1
         ' The actions run in command-line order, so "/B /R" optimises first and then restarts.
         ' Once batch mode is on, a longer argument beginning with /B or /R also triggers its
-        ' action.
-        Dim strParamArg As String = args(i).Substring(0, 2).ToUpper()
+        ' action; a shorter one is skipped.
+        Dim strParamArg As String = Strings.Left(args(i), 2).ToUpper()
         Select Case strParamArg
           Case "/B"
             Me.btnOptimize_Click(sender, e)
@@ -318,9 +318,10 @@ Public Class frmMain
         If File.Exists(strCurrentMDB.ToUpper().Replace(".MDB", ".LDB")) Then
           strErrorDetail = "ファイルが使用中です。"
           blnOptimizeSuccess = False
-        Else
-          ' This is the only step that replaces the live database. Any exception here is reported
-          ' as the file being in use, whatever its real cause.
+        ElseIf blnOptimizeSuccess Then
+          ' This is the only step that replaces the live database, and only with a completed
+          ' compaction. Any exception here is reported as the file being in use, whatever its real
+          ' cause.
           System.IO.File.Copy(strTempMdbName + "@", strCurrentMDB, True)
         End If
       Catch ex As Exception
@@ -339,7 +340,8 @@ Public Class frmMain
     Else
       ' GT mode compacts every .mdb in the configured file's folder and all its subfolders. The
       ' configured path only supplies that folder. Each file gets its own scratch copy and its own
-      ' copy-back.
+      ' copy-back, so the scratch file made above is not used.
+      File.Delete(strTempMdbName)
       Dim MdbFiles As String() = Directory.GetFiles(System.IO.Path.GetDirectoryName(strCurrentMDB), "*.mdb", SearchOption.AllDirectories)
       For Each mdbFile In MdbFiles
         strCurrentOpeFileName = System.IO.Path.GetFileName(mdbFile)
@@ -350,7 +352,7 @@ Public Class frmMain
           If File.Exists(mdbFile.ToUpper().Replace(".MDB", ".LDB")) Then
             strErrorDetail = "ファイルが使用中です。"
             blnOptimizeSuccess = False
-          Else
+          ElseIf blnOptimizeSuccess Then
             System.IO.File.Copy(strTempMdbName + "@", mdbFile, True)
           End If
         Catch ex As Exception
@@ -809,6 +811,7 @@ Public Class frmMain
           strCurrentRBK = .GetIniString("Application", "BackupPath", "")
           strCurrentLOG = .GetIniString("Application", "LogPath", "")
           strDelRecord = .GetIniString("DbDelete", "DelRecord", "")
+          If blnIsGT Then strDelRecord = "0"
         End With
       End If
       Return False
@@ -828,6 +831,7 @@ Public Class frmMain
           strCurrentRBK = .GetIniString("Application", "BackupPath", "")
           strCurrentLOG = .GetIniString("Application", "LogPath", "")
           strDelRecord = .GetIniString("DbDelete", "DelRecord", "")
+          If blnIsGT Then strDelRecord = "0"
         End With
       End If
       Return False
@@ -865,6 +869,7 @@ Public Class frmMain
           strCurrentRBK = .GetIniString("Application", "BackupPath", "")
           strCurrentLOG = .GetIniString("Application", "LogPath", "")
           strDelRecord = .GetIniString("DbDelete", "DelRecord", "")
+          If blnIsGT Then strDelRecord = "0"
         End With
       End If
       Return False
@@ -903,7 +908,7 @@ Public Class frmMain
 
   ''' <summary>
   ''' Sizes are shown in KB truncated with Int. For example, 5,000,000 bytes shows as 4,882 KB. In
-  ''' non-GT mode a missing file leaves the label empty.
+  ''' non-GT mode a missing file, and in GT mode a missing folder, leaves the label empty.
   ''' </summary>
   Private Sub ChkFileSize()
     lblMsg.Text = ""
@@ -920,6 +925,7 @@ Public Class frmMain
         mdbSize = Int(objMDB.Length / 1024)
       End If
     Else
+      If Not Directory.Exists(System.IO.Path.GetDirectoryName(strCurrentMDB)) Then Exit Sub
       Dim MdbFiles As String() = Directory.GetFiles(System.IO.Path.GetDirectoryName(strCurrentMDB), "*.mdb", SearchOption.AllDirectories)
       Dim objMDB As FileInfo
       lblMsg.Text = "MDBファイルサイズ："
@@ -993,6 +999,7 @@ Public Class frmMain
       strCurrentRBK = .GetIniString("Application", "BackupPath", "")
       strCurrentLOG = .GetIniString("Application", "LogPath", "")
       strDelRecord = .GetIniString("DbDelete", "DelRecord", "")
+      If blnIsGT Then strDelRecord = "0"
     End With
     'MDBファイルサイズのチェック
     ChkFileSize()

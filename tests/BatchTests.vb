@@ -40,6 +40,13 @@ Public Class BatchTests
         Dim log As String = LogText(mdb)
         Assert.Contains(vbTab & "other.mdb　：" & Kb(other), log)
         Assert.Contains("最適化完了", log)
+
+        ' 圧縮に失敗したファイルはそのまま
+        Damage(other)
+        Dim saved As Byte() = File.ReadAllBytes(other)
+        Assert.Equal(0, RunProgram("/B"))
+        Assert.Equal(saved, File.ReadAllBytes(other))
+        Assert.Contains("other.mdbファイルは元に戻され、以降の操作はキャンセルされました。", LogText(mdb))
     End Sub
 
     <Fact>

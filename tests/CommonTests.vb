@@ -26,12 +26,17 @@ Public Class CommonTests
     <Fact>
     Public Sub DeleteCutoffKeepsEntriesEndingOnTheCutoffDay()
         Dim mdb As String = NewMdb()
-        Sql(mdb, "DELETE FROM event; INSERT INTO event VALUES (1, 1, 7, 4, '2026-12-05 23:59:59'), (1, 2, 7, 4, '2026-12-06 00:00:00'), (1, 3, 7, 4, '2026-12-06 10:00:00');")
+        Sql(mdb, "DELETE FROM event; INSERT INTO event VALUES (1, 1, 7, 4, '2026-12-05 23:59:59'), (1, 2, 7, 4, '2026-12-06 00:00:00'), (1, 3, 7, 4, '2026-12-06 10:00:00'), (1, 4, 7, 4, datetime('now', 'localtime'));")
         Dim objSql As SqlInterface = Connect(mdb)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Try
             Dim rows As DataTable = New commonDB().GetDelRecord(objSql, #12/6/2026 10:00:00 AM#)
             Assert.Equal({1L}, rows.Rows.Cast(Of DataRow)().Select(Function(r) CLng(r("event_id"))))
+            ' 過去のデータは今日より前に終わったもの。日付の区切りが "/" でない文化でも同じ
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("hu-HU")
+            Assert.Equal(3, New commonDB().GetPastRecord(objSql).Rows.Count)
         Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
             objSql.Disconnect()
         End Try
     End Sub

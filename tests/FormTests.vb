@@ -136,6 +136,15 @@ Public Class FormTests
                  End Sub)
         Assert.Equal("1", New commonINI(IniPath).GetIniString("Application", "ManagerGT", ""))
 
+        ' GT でMDBのフォルダが無ければサイズは空欄
+        Dim gone As String = NewMdb()
+        WriteIni(gone)
+        Directory.Delete(Path.GetDirectoryName(gone), True)
+        WithMain(Sub(main)
+                     Ui.Hover(main.lblMsg)
+                     Assert.Equal("", main.lblMsg.Text)
+                 End Sub)
+
         StopManagers()
         WithMain(Sub(main) Assert.True(main.Visible))
         Assert.Equal({"エラー|mAgicTVマネージャが検出できませんでした。" & vbCrLf & "mAgicTVマネージャを起動してから実行してください。"}, ui.Messages)
@@ -165,6 +174,16 @@ Public Class FormTests
         Next
         Assert.DoesNotContain("10日前として算出します", reports(0))
         Assert.Contains("10日前として算出します", reports(1))
+
+        ' 表示までにファイルが無くなっていれば失敗を示し、一時ファイルを残さない
+        Dim temps As Integer = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Length
+        ui.Run(Sub()
+                   Using report As New analyze With {.strCurrentMDB = mdb & ".missing", .strDelDay = ""}
+                       report.ShowDialog()
+                   End Using
+               End Sub)
+        Assert.EndsWith("データの取得に失敗しました。" & vbCrLf & vbCrLf & "処理は中断されました。" & vbCrLf, reports.Last())
+        Assert.Equal(temps, Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Length)
     End Sub
 
     <Fact>
@@ -174,7 +193,11 @@ Public Class FormTests
         Dim before As Long = New FileInfo(mdb).Length
         WriteIni(mdb)
         StartManager()
-        WithMain(Sub(main) main.btnOptimize.PerformClick())
+        WithMain(Sub(main)
+                     ' 日付の区切りが "/" でない文化でも同じ日付で削除する
+                     Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("hu-HU")
+                     main.btnOptimize.PerformClick()
+                 End Sub)
         Assert.Equal({"最適化完了|不要なＤＢレコードは削除されました。" & vbCrLf & "MDBファイルは正常に最適化されました。"}, ui.Messages)
         Assert.Equal(20, Count(mdb, "event"))
         Assert.Equal(20, Count(mdb, "shortevent_desc"))
@@ -196,7 +219,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub OptimizeStopsOnLockedMissingOrForeignFile()
+    Public Sub OptimizeStopsOnLockedMissingForeignOrDamagedFile()
         StartManager()
         ui.OnDialog = AddressOf CancelSettings
         ' ロックファイルの確認はパスを大文字にして行うため、大文字だけの相対パスで置く
@@ -221,6 +244,15 @@ Public Class FormTests
         Assert.Equal({"排他エラー|MDBファイルが使用中です。しばらく待って再度試行してください。", "設定エラー|ファイルが見つかりません。",
                       "ＤＢエラー|MDBファイルがmAgicTVのものではありません。"}, ui.Messages)
         Assert.Equal("not a database", File.ReadAllText(foreign))
+
+        ' 圧縮に失敗したら元のファイルはそのまま
+        Dim damaged As String = NewMdb()
+        Damage(damaged)
+        Dim saved As Byte() = File.ReadAllBytes(damaged)
+        WriteIni(damaged, "0")
+        WithMain(Sub(main) main.btnOptimize.PerformClick())
+        Assert.Equal("最適化エラー|MDBファイルの最適化に失敗しました。" & vbCrLf & "ファイルは全て元に戻されました。", ui.Messages.Last())
+        Assert.Equal(saved, File.ReadAllBytes(damaged))
     End Sub
 
     <Fact>

@@ -56,6 +56,15 @@ Friend Module Env
         Sql(mdb, "CREATE TABLE junk (x); INSERT INTO junk VALUES (zeroblob(200000)); DROP TABLE junk;")
     End Sub
 
+    ''' <summary>おまかせ録画条件のページを壊す（開けるが、圧縮は途中で失敗し空のファイルを残す）</summary>
+    Public Sub Damage(ByVal mdb As String)
+        Dim offset As Long = (CLng(Sql(mdb, "SELECT rootpage FROM sqlite_master WHERE name = 'auto_record_rule'")) - 1) * CLng(Sql(mdb, "PRAGMA page_size"))
+        Using file As New FileStream(mdb, FileMode.Open)
+            file.Position = offset
+            file.WriteByte(0)
+        End Using
+    End Sub
+
     ''' <summary>プログラムと同じ形のファイルサイズ（KB、切り捨て）</summary>
     Public Function Kb(ByVal path As String) As String
         Return (New FileInfo(path).Length \ 1024).ToString("#,##0") & " KB"
