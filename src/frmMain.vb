@@ -264,10 +264,10 @@ Public Class frmMain
     blnDBDelSuccess = False
     curProcessMessage = ""
     ' The compaction works on a scratch copy: the live MDB is only overwritten by the copy-back
-    ' step below, and only when no lock file is present. GetTempFileName creates an empty file, so
-    ' the copy must overwrite it.
-    strTempMdbName = System.IO.Path.GetTempFileName()
+    ' step below, and only when the compaction succeeded and no lock file is present.
+    ' GetTempFileName creates an empty file, so the copy must overwrite it.
     If (Not blnIsGT) Then
+      strTempMdbName = System.IO.Path.GetTempFileName()
       System.IO.File.Copy(strCurrentMDB, strTempMdbName, True)
       If strDelRecord = "1" Then
         Dim datDelDate As Date = Nothing
@@ -340,8 +340,7 @@ Public Class frmMain
     Else
       ' GT mode compacts every .mdb in the configured file's folder and all its subfolders. The
       ' configured path only supplies that folder. Each file gets its own scratch copy and its own
-      ' copy-back, so the scratch file made above is not used.
-      File.Delete(strTempMdbName)
+      ' copy-back.
       Dim MdbFiles As String() = Directory.GetFiles(System.IO.Path.GetDirectoryName(strCurrentMDB), "*.mdb", SearchOption.AllDirectories)
       For Each mdbFile In MdbFiles
         strCurrentOpeFileName = System.IO.Path.GetFileName(mdbFile)
