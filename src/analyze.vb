@@ -15,7 +15,6 @@ Public Class analyze
     End Sub
 
     Private Sub AnalyzeMDB()
-        Dim objCommon As common = New common
         Dim objDB As commonDB = New commonDB
 
         'オープンするファイル名を取得　※最適化完了後に解凍を行ったときに更適化前にすり替わる際に
@@ -26,7 +25,7 @@ Public Class analyze
         txtPrint.Clear()
 
         Dim strCon As String = "Provider=Microsoft.Jet.OLEDB.4.0;"
-        Dim strPass As String = ";Persist Security Info=False;User ID=Admin;Jet OLEDB:Database Password=" & objCommon.MDB_PASS
+        Dim strPass As String = ";Persist Security Info=False;User ID=Admin;Jet OLEDB:Database Password=" & common.MDB_PASS
 
         ' --- コネクション文字列作成
         Dim strCon1 As String = _

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports SQLInt = mAgicTV_DbOptimizer.SqlInterface
 Imports System.Text
 
 ''' <summary>
@@ -467,12 +466,12 @@ Public Class frmMain
       Dim strSubConnection As String = ";Persist Security Info=False;User ID=Admin"
       ' Only the old manager's database takes the password. A GT database is opened without one.
       If Not blnIsGT Then
-        strSubConnection &= ";Jet OLEDB:Database Password=" & objCommon.MDB_PASS
+        strSubConnection &= ";Jet OLEDB:Database Password=" & common.MDB_PASS
       End If
 
       strConnection &= "Data Source=" & strCurrentMDB.Trim() & strSubConnection
 
-      Dim objSql As New SQLInt
+      Dim objSql As New SqlInterface
       Try
         objSql.Connect(strConnection, -1)
 
@@ -523,12 +522,12 @@ Public Class frmMain
 
       Dim strSubConnection As String = ";Persist Security Info=False;User ID=Admin"
       If Not blnIsGT Then
-        strSubConnection &= ";Jet OLEDB:Database Password=" & objCommon.MDB_PASS
+        strSubConnection &= ";Jet OLEDB:Database Password=" & common.MDB_PASS
       End If
 
       strConnection &= "Data Source=" & strCurrentMDB.Trim() & strSubConnection
 
-      Dim objSql As New SQLInt
+      Dim objSql As New SqlInterface
       Try
         objSql.Connect(strConnection, -1)
         ' The whole import runs in one transaction. If loadCSV fails or throws, the existing rules
