@@ -28,7 +28,7 @@ Public Class analyze
         Dim strPass As String = ";Persist Security Info=False;User ID=Admin;Jet OLEDB:Database Password=" & common.MDB_PASS
 
         ' --- コネクション文字列作成
-        Dim strCon1 As String = _
+        Dim strConnection As String = _
         strCon & "Data Source=" + tempFile.Trim + strPass
 
         ' --- SQLインターフェイス作成 ---
@@ -43,7 +43,7 @@ Public Class analyze
             System.IO.File.Copy(strCurrentMDB, tempFile, True)
 
             ' --- 接続 ---
-            objSqlInterface.Connect(strCon1, -1)
+            objSqlInterface.Connect(strConnection, -1)
 
             ' --- データ要素取得
             Dim dt As DataTable = New DataTable

@@ -11,8 +11,8 @@ Public Class config
     Private Sub config_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
 
         '設定ファイルのオープン
-        Dim comAry As New common
-        Dim iniAry As New commonINI(comAry.strIniName)
+        Dim objCommon As New common
+        Dim objINI As New commonINI(objCommon.strIniName)
 
         txtMDB.Text = ""
 
@@ -22,7 +22,7 @@ Public Class config
         Dim flgRestart As String
         Dim strDeviceID As String
 
-        With iniAry
+        With objINI
 
             'Application
             txtMDB.Text = .GetIniString("Application", "DbFilePath", "")
@@ -138,8 +138,8 @@ Public Class config
                 ' 次に閉じるとき（Mono ではキャンセルボタンの処理より先に閉じる）に残さない
                 intCloseMode = 0
                 '設定ファイルのオープン
-                Dim comAry As New common
-                Dim iniAry As New commonINI(comAry.strIniName)
+                Dim objCommon As New common
+                Dim objINI As New commonINI(objCommon.strIniName)
 
                 Dim flgDelRecord As String = "0"
                 Dim flgRestart As String = "0"
@@ -191,7 +191,7 @@ Public Class config
                 End If
 
 
-                With iniAry
+                With objINI
                     ' The whole set is written only when a DB path is given. Otherwise the INI is
                     ' left untouched, but the folders below are still created.
                     If txtMDB.Text.Trim <> "" Then

@@ -49,7 +49,7 @@ Partial Class frmMain
     Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripSeparator
     Me.Tools_ConfigMenuItem = New System.Windows.Forms.ToolStripMenuItem
     Me.HelpMenuItem = New System.Windows.Forms.ToolStripMenuItem
-    Me.Help_ShowAbautMenuItem = New System.Windows.Forms.ToolStripMenuItem
+    Me.Help_ShowAboutMenuItem = New System.Windows.Forms.ToolStripMenuItem
     Me.lblMsg = New System.Windows.Forms.Label
     Me.GroupBox1.SuspendLayout()
     Me.GroupBox2.SuspendLayout()
@@ -250,16 +250,16 @@ Partial Class frmMain
     '
     'HelpMenuItem
     '
-    Me.HelpMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.Help_ShowAbautMenuItem})
+    Me.HelpMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.Help_ShowAboutMenuItem})
     Me.HelpMenuItem.Name = "HelpMenuItem"
     Me.HelpMenuItem.Size = New System.Drawing.Size(75, 22)
     Me.HelpMenuItem.Text = "ヘルプ(&H)"
     '
-    'Help_ShowAbautMenuItem
+    'Help_ShowAboutMenuItem
     '
-    Me.Help_ShowAbautMenuItem.Name = "Help_ShowAbautMenuItem"
-    Me.Help_ShowAbautMenuItem.Size = New System.Drawing.Size(160, 22)
-    Me.Help_ShowAbautMenuItem.Text = "バージョン情報"
+    Me.Help_ShowAboutMenuItem.Name = "Help_ShowAboutMenuItem"
+    Me.Help_ShowAboutMenuItem.Size = New System.Drawing.Size(160, 22)
+    Me.Help_ShowAboutMenuItem.Text = "バージョン情報"
     '
     'lblMsg
     '
@@ -322,7 +322,7 @@ Partial Class frmMain
   Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripSeparator
   Friend WithEvents File_QuitMenuItem As System.Windows.Forms.ToolStripMenuItem
   Friend WithEvents HelpMenuItem As System.Windows.Forms.ToolStripMenuItem
-  Friend WithEvents Help_ShowAbautMenuItem As System.Windows.Forms.ToolStripMenuItem
+  Friend WithEvents Help_ShowAboutMenuItem As System.Windows.Forms.ToolStripMenuItem
   Friend WithEvents Tools_ShowLogMenuItem As System.Windows.Forms.ToolStripMenuItem
   Friend WithEvents btnAnalyze As System.Windows.Forms.Button
   Friend WithEvents lblMsg As System.Windows.Forms.Label

@@ -177,7 +177,7 @@ Public Class frmMain
     Dim strTempMdbName As String = ""
 
     Dim strLogFile As String = ""
-    Dim dtmMDBsize As System.IO.FileInfo
+    Dim objMDB As System.IO.FileInfo
     Dim strDelDay As String
 
     Dim currentTimeStamp As DateTime = Now()
@@ -244,17 +244,17 @@ Public Class frmMain
 
     If blnBatchMode Then
       If Not blnIsGT Then
-        dtmMDBsize = New FileInfo(strCurrentMDB)
+        objMDB = New FileInfo(strCurrentMDB)
         ' The before and after sizes are logged only in batch mode. Interactive runs show the size
         ' on the form instead.
-        objCommon.WriteLogFile(strLogFile, "最適化前ファイルサイズ： " & Int(dtmMDBsize.Length / 1024).ToString("#,##0") & " KB")
+        objCommon.WriteLogFile(strLogFile, "最適化前ファイルサイズ： " & Int(objMDB.Length / 1024).ToString("#,##0") & " KB")
       Else
         '複数MDBファイル
         Dim MdbFiles As String() = Directory.GetFiles(System.IO.Path.GetDirectoryName(strCurrentMDB), "*.mdb", SearchOption.AllDirectories)
         objCommon.WriteLogFile(strLogFile, "最適化前ファイルサイズ：")
         For Each mdbFile In MdbFiles
-          dtmMDBsize = New FileInfo(mdbFile)
-          mdbSize = Int(dtmMDBsize.Length / 1024)
+          objMDB = New FileInfo(mdbFile)
+          mdbSize = Int(objMDB.Length / 1024)
           objCommon.WriteLogFile(strLogFile, (vbTab & System.IO.Path.GetFileName(mdbFile) & "　：" & mdbSize.ToString("#,##0") & " KB"))
         Next
       End If
@@ -415,15 +415,15 @@ Public Class frmMain
 
     If blnBatchMode Then
       If Not blnIsGT Then
-        dtmMDBsize = New FileInfo(strCurrentMDB)
-        objCommon.WriteLogFile(strLogFile, "最適化後ファイルサイズ： " & Int(dtmMDBsize.Length / 1024).ToString("#,##0") & " KB")
+        objMDB = New FileInfo(strCurrentMDB)
+        objCommon.WriteLogFile(strLogFile, "最適化後ファイルサイズ： " & Int(objMDB.Length / 1024).ToString("#,##0") & " KB")
       Else
         '複数MDBファイル
         Dim MdbFiles As String() = Directory.GetFiles(System.IO.Path.GetDirectoryName(strCurrentMDB), "*.mdb", SearchOption.AllDirectories)
         objCommon.WriteLogFile(strLogFile, "最適化後ファイルサイズ：")
         For Each mdbFile In MdbFiles
-          dtmMDBsize = New FileInfo(mdbFile)
-          mdbSize = Int(dtmMDBsize.Length / 1024)
+          objMDB = New FileInfo(mdbFile)
+          mdbSize = Int(objMDB.Length / 1024)
           objCommon.WriteLogFile(strLogFile, (vbTab & System.IO.Path.GetFileName(mdbFile) & "　：" & mdbSize.ToString("#,##0") & " KB"))
         Next
       End If
@@ -1003,7 +1003,7 @@ Public Class frmMain
     ChkFileSize()
   End Sub
 
-  Private Sub Help_ShowAbautMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Help_ShowAbautMenuItem.Click
+  Private Sub Help_ShowAboutMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Help_ShowAboutMenuItem.Click
     about.ShowDialog()
   End Sub
 

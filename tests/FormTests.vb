@@ -338,7 +338,7 @@ Public Class FormTests
                           shown = box.lblTitle.Text & "|" & box.lblVersion.Text
                           box.btnOK.PerformClick()
                       End Sub
-        WithMain(Sub(main) main.Help_ShowAbautMenuItem.PerformClick())
+        WithMain(Sub(main) main.Help_ShowAboutMenuItem.PerformClick())
         Assert.Equal("mAgicTVDbOptimizer|バージョン 1.0.0.0", shown)
     End Sub
 
