@@ -46,7 +46,7 @@ Public Class analyze
             objSqlInterface.Connect(strConnection, -1)
 
             ' --- データ要素取得
-            Dim dt As DataTable = New DataTable
+            Dim dt As DataTable
 
             '全体データ
             Me.AppendLine("全体のデータ件数：")
@@ -66,7 +66,6 @@ Public Class analyze
             )
 
             '過去のデータ
-            dt = New DataTable
             Me.AppendLine("")
             Me.AppendLine("過去のデータ件数：")
             dt = objDB.GetPastRecord(objSqlInterface)
@@ -75,7 +74,6 @@ Public Class analyze
             )
 
             '削除可能なデータ
-            dt = New DataTable
             Me.AppendLine("")
             Me.AppendLine("設定値に基づいた削除可能なデータ件数：")
             ' Only an empty value falls back to 10. A non-numeric value makes CInt throw and ends

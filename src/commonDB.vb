@@ -16,7 +16,7 @@ Public Class commonDB
         ' AppendLine ends each fragment with a newline, which the SQL parser treats as whitespace
         ' between clauses.
         Dim myCmd As New Text.StringBuilder
-        Dim ret As New DataTable
+        Dim ret As DataTable
 
         Try
 
@@ -52,7 +52,7 @@ Public Class commonDB
     Public Function GetAllRecord(ByVal DbAccess As SqlInterface) As DataTable
 
         Dim myCmd As New Text.StringBuilder
-        Dim ret As New DataTable
+        Dim ret As DataTable
 
         Try
 
@@ -79,7 +79,7 @@ Public Class commonDB
     Public Function GetPastRecord(ByVal DbAccess As SqlInterface) As DataTable
 
         Dim myCmd As New Text.StringBuilder
-        Dim ret As New DataTable
+        Dim ret As DataTable
 
         Try
 

@@ -71,7 +71,7 @@ Public Class frmMain
       For i As Integer = 1 To args.Count - 1
         Dim strParamArg As String = args(i)
         If strParamArg.Length = 2 Then
-          Select Case args(i).Substring(0, 2).ToUpper()
+          Select Case strParamArg.ToUpper()
             Case "/B", "/R"
               'バッチモードで起動された場合
               blnBatchMode = True
@@ -180,11 +180,9 @@ Public Class frmMain
     Dim objMDB As System.IO.FileInfo
     Dim strDelDay As String
 
-    Dim currentTimeStamp As DateTime = Now()
-    Dim currentDateStamp As DateTime = currentTimeStamp.Date
     ' One log file per day, named yyyyMMdd_BatchLog.log inside LogPath. Every batch run on the
     ' same day writes to it.
-    strLogFile = strCurrentLOG & "\" & currentDateStamp.ToString("yyyyMMdd") & "_BatchLog.log"
+    strLogFile = strCurrentLOG & "\" & Now.ToString("yyyyMMdd") & "_BatchLog.log"
 
     strDelDay = objINI.GetIniString("DbDelete", "BackDeleteDay", "")
 
@@ -561,9 +559,7 @@ Public Class frmMain
     Dim objProcess As Process = Nothing
 
     Dim strLogFile As String = ""
-    Dim currentTimeStamp As DateTime = Now()
-    Dim currentDateStamp As DateTime = currentTimeStamp.Date
-    strLogFile = strCurrentLOG & "\" & currentDateStamp.ToString("yyyyMMdd") & "_BatchLog.log"
+    strLogFile = strCurrentLOG & "\" & Now.ToString("yyyyMMdd") & "_BatchLog.log"
 
     ' In batch mode, restart runs only when the manager is positively detected as the old type.
     ' Both GT and Unknown are logged and skipped. Interactively, GT is blocked instead by the
@@ -608,9 +604,9 @@ Public Class frmMain
     ' Processes are killed in this order, with mtvManager last. The manager's executable path is
     ' taken from the first instance found, before it is killed, so it can be relaunched
     ' afterwards.
-    Dim strActiveProcess As New ArrayList({"mtvGuide", "mtvRcon", "mtvPlayer", "mtvTV", "mtvManager"})
+    Dim strActiveProcess As String() = {"mtvGuide", "mtvRcon", "mtvPlayer", "mtvTV", "mtvManager"}
     For i As Integer = 0 To strActiveProcess.Count - 1
-      For Each selProcess As Process In Process.GetProcessesByName(CStr(strActiveProcess(i)))
+      For Each selProcess As Process In Process.GetProcessesByName(strActiveProcess(i))
         strProcName = selProcess.ProcessName
         If Not blnBatchMode Then Application.DoEvents()
         If strProcName = "mtvManager" And curManagerExePath = "" Then
@@ -635,10 +631,10 @@ Public Class frmMain
     ' Services are stopped and later started in this same order. ControlServices is treated as
     ' successful only when its result text contains "Successfully". The first failure aborts the
     ' run, leaving the processes killed and any already-stopped services stopped.
-    Dim mtvSv As ArrayList = New ArrayList({"Capture Device Service", "IviRegMgr", "mAgicTVDigital"})
+    Dim mtvSv As String() = {"Capture Device Service", "IviRegMgr", "mAgicTVDigital"}
     For i As Integer = 0 To mtvSv.Count - 1
       If Not blnBatchMode Then Application.DoEvents()
-      workResult = objCommon.ControlServices(CType(mtvSv(i), String), common.WinService.ServiceStop, workServerName)
+      workResult = objCommon.ControlServices(mtvSv(i), common.WinService.ServiceStop, workServerName)
       If workResult.IndexOf("Successfully") < 0 Then
         Me.Cursor = Cursors.Default
         If blnBatchMode Then
@@ -709,7 +705,7 @@ Public Class frmMain
     'サービスの開始
     For i As Integer = 0 To mtvSv.Count - 1
       If Not blnBatchMode Then Application.DoEvents()
-      workResult = objCommon.ControlServices(CType(mtvSv(i), String), common.WinService.ServiceStart, workServerName)
+      workResult = objCommon.ControlServices(mtvSv(i), common.WinService.ServiceStart, workServerName)
       If workResult.IndexOf("Successfully") < 0 Then
         Me.Cursor = Cursors.Default
         If blnBatchMode Then
