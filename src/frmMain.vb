@@ -625,7 +625,6 @@ Public Class frmMain
     End If
 
     '一旦サービス停止
-    Dim blnSuccess As Boolean = False
     Dim workResult As String = ""
     Dim workServerName As String = System.Environment.MachineName
     ' Services are stopped and later started in this same order. ControlServices is treated as
